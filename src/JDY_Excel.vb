@@ -215,6 +215,7 @@ Public Class JDY_Excel
         If CBool(CurrentRowItem.ExpPara("sfslhs")) = True Then
             ReadQtyBall()
         End If
+        ReadFA()
 
         ' An empty account list fails the row item here, after every reader has run.
         If CType(CurrentRowItem.ExpPara(AccountList), List(Of Account)).Count = 0 Then
@@ -887,7 +888,7 @@ Public Class JDY_Excel
             End If
         Next
         If Not balance_Qty.AcctCode = "" Then
-            balance_Qty.B_Num = FormatValue(dr(dictIndex("qc") + 1), Enums.iDataFormat.iCurrency) * IIf(OutAccount.AcctDC = "借", 1, -1) * IIf((FormatValue(dr(dictIndex("qc") + 1), Enums.iDataFormat.iString).ToString() = "借"), 1, -1)
+            balance_Qty.B_Num = FormatValue(dr(dictIndex("qc") + 1), Enums.iDataFormat.iCurrency) * IIf(OutAccount.AcctDC = "借", 1, -1) * IIf((FormatValue(dr(dictIndex("qc")), Enums.iDataFormat.iString).ToString() = "借"), 1, -1)
             ' Quantity before this period is the year-to-date debit quantity minus this period's,
             ' e.g. 50 - 10 = 40. Credit quantities are read two columns to the right of each
             ' heading.
