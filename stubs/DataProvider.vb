@@ -35,8 +35,12 @@ Namespace Core
 
         ''' <summary>All rows that CommandText selects.</summary>
         Public Function GetDataTable() As DataTable
+            Return Me.Fill(Me.CommandText)
+        End Function
+
+        Friend Function Fill(ByVal Text As String) As DataTable
             Dim Result As New DataTable
-            Using Adapter As New SqliteDataAdapter(Me.Command(Me.CommandText))
+            Using Adapter As New SqliteDataAdapter(Me.Command(Text))
                 Adapter.Fill(Result)
             End Using
             Return Result
@@ -140,11 +144,7 @@ Namespace Core
     Public NotInheritable Class SQLOperator
         ''' <summary>A row a table, in the column TABLE_NAME.</summary>
         Public Shared Function GetTables(ByVal Provider As DataProvider, ByVal TableType As String) As DataTable
-            Dim Result As New DataTable
-            Using Adapter As New SqliteDataAdapter(Provider.Command("SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table' ORDER BY name"))
-                Adapter.Fill(Result)
-            End Using
-            Return Result
+            Return Provider.Fill("SELECT name AS TABLE_NAME FROM sqlite_master WHERE type='table' ORDER BY name")
         End Function
 
         ''' <summary>Whether the table has the column; Jet's names are case-insensitive.</summary>

@@ -146,9 +146,8 @@ Namespace Std
                 Table.ReadXml(Text)
                 Return Me.TranData(Table)
             End If
-            Dim Source As DataProvider = If(Owner.CurrentRowItem.ItemConn, Owner.CurrentMainConfig.MainConn)
-            Source.CommandText = Text
-            Return Me.TranData(Source.GetDataTable())
+            Owner.RowSource.CommandText = Text
+            Return Me.TranData(Owner.RowSource.GetDataTable())
         End Function
 
         Public Function TranData(ByVal Table As DataTable) As Boolean
@@ -164,6 +163,13 @@ Namespace Std
         Public Property CurrentTransfer As TransferStep
         ''' <summary>The steps that the last Collect skipped, since a table that they read is missing.</summary>
         Public ReadOnly Property SkippedSteps As New List(Of String)
+
+        ''' <summary>Where the row item's data is: its ItemConn, else MainConn.</summary>
+        Friend ReadOnly Property RowSource As DataProvider
+            Get
+                Return If(Me.CurrentRowItem.ItemConn, Me.CurrentMainConfig.MainConn)
+            End Get
+        End Property
 
         Protected Overridable Sub CustomizeDataRow(ByRef Item As FinRowItem)
         End Sub
@@ -208,8 +214,7 @@ Namespace Std
             Dim Checkers As List(Of Checker) = Service.GLChecker.Concat(Service.ICChecker).Concat(Service.FAChecker).Concat(Service.WageChecker).Where(Function(C) C.TableName <> "").ToList()
             Dim Tables As List(Of String) = Nothing
             If Checkers.Count > 0 Then
-                Dim Source As DataProvider = If(Item.ItemConn, Me.CurrentMainConfig.MainConn)
-                Tables = SQLOperator.GetTables(Source, "").Rows.Cast(Of DataRow).Select(Function(R) CStr(R("TABLE_NAME")).ToUpperInvariant()).ToList()
+                Tables = SQLOperator.GetTables(Me.RowSource, "").Rows.Cast(Of DataRow).Select(Function(R) CStr(R("TABLE_NAME")).ToUpperInvariant()).ToList()
             End If
 
             Dim Result As New DataSet
