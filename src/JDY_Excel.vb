@@ -14,7 +14,7 @@ Public Class JDY_Excel
     Inherits LibFinCollect
 
     ''' <summary>
-    ''' The first period to collect, taken from a balance file name in GetAccounts.
+    ''' The first period to collect, taken in GetPeriods from the current row item's balance file name.
     ''' </summary>
     Private startP As Integer = 1
 
@@ -69,6 +69,9 @@ Public Class JDY_Excel
                 ' accounting systems, so a wrong name fails before any data is read. Its result is
                 ' not used. "科目列表_2013小企业" gives "2013小企业".
                 getKMLB(sKJZZ, "0")
+                For Each f As FinRowItem In _R
+                    If CStr(f.ExpPara("kjzd")) = "" Then f.ExpPara("kjzd") = sKJZZ
+                Next
             End If
             ' A balance file name needs exactly three parts, e.g. "科目余额表_XX公司_2019年第3期" gives
             ' company "XX公司", year 2019 and period 3. Foreign-currency balance files are excluded.
@@ -108,8 +111,8 @@ Public Class JDY_Excel
                 ' pair is skipped, and the first one's period is kept for it.
                 If checkdate.Contains(sAcctName & nYear) Then Continue For
                 checkdate.Add(sAcctName & nYear)
-                ' GetPeriods lists periods from here to 12. The field belongs to the instance, so
-                ' the last row item added sets it.
+                ' GetPeriods lists periods from here to 12, and ReadBal reads only this file, for
+                ' this row item.
                 startP = nMonth
                 fin = New Std.FinRowItem
                 fin.Code = ""
@@ -123,8 +126,10 @@ Public Class JDY_Excel
                 fin.ExpPara.Add(ForeigncurrencyList, New List(Of Foreigncurrency))
                 fin.ExpPara.Add(QtyBalList, New List(Of QtyBal))
                 ' kjzd is the accounting system from the 科目列表 file seen before this point in the
-                ' path list, or "" if there was none.
+                ' path list, or, if there was none, from the next one after it.
                 fin.ExpPara.Add("kjzd", sKJZZ)
+                fin.ExpPara.Add("startP", nMonth)
+                fin.ExpPara.Add("kmyeb", _argList(i))
                 ' Both flags start False. ReadAccount sets them when the account list has 外币 or 数量
                 ' columns.
                 fin.ExpPara.Add("sfslhs", False)
@@ -178,6 +183,7 @@ Public Class JDY_Excel
         '需要：返回期间列表；
         Dim _R As List(Of Integer) = New List(Of Integer)
         '添加所需要的月份，如果整个表采集的时候不需要月份，则不需要重载并返回列表
+        startP = CInt(CurrentRowItem.ExpPara("startP"))
         If startP = 0 Then startP = 1
         ' A startP of 3 gives periods 3 to 12; a value of 0 is treated as 1.
         For i As Integer = startP To 12 Step 1
@@ -235,6 +241,7 @@ Public Class JDY_Excel
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
             Dim fileName As String = FileOperator.GetFileNameWOExt(_argList(i))
+            If _argList(i) <> CStr(CurrentRowItem.ExpPara("kmyeb")) Then Continue For
             If fileName.Contains("外币") Or Not fileName.Contains("科目余额表") Or Not fileName.Contains("_") Or Not fileName.Contains("年") Or Not fileName.Contains("期") Or fileName.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries).Length < 3 Then
                 Continue For
 
@@ -730,7 +737,7 @@ Public Class JDY_Excel
             iTitleRow = 1
         End If
         If iTitleRow Then Return
-        Dim OutAccount As Account = GetOutAccount(CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)))
+        Dim OutAccount As Account = GetOutAccount(CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0))
 
         Dim balListTemp As List(Of Balance) = CType(CurrentRowItem.ExpPara(BalList), List(Of Balance))
         ' GetOutAccount returns an empty Account when the code is not in the account list. Because
@@ -740,9 +747,9 @@ Public Class JDY_Excel
         End If
         For r = 0 To balListTemp.Count - 1 Step 1
             ' Only accounts whose 外币 column is filled and is not "RMB" take foreign amounts. The
-            ' match needs both the full code cell and the full name text, which AddBalRow keeps in
-            ' kmmc.
-            If balListTemp(r).AcctCode = FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) And OutAccount.wb.Trim <> "RMB" And OutAccount.wb <> "" Then
+            ' match needs both the base code, as AddBalRow keeps it, and the full name text, which
+            ' AddBalRow keeps in kmmc.
+            If balListTemp(r).AcctCode = CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) And OutAccount.wb.Trim <> "RMB" And OutAccount.wb <> "" Then
                 balance_wb = balListTemp(r)
                 Exit For
             End If
@@ -873,16 +880,16 @@ Public Class JDY_Excel
             iTitleRow = 1
         End If
         If iTitleRow Then Return
-        Dim OutAccount As Account = GetOutAccount(CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)))
+        Dim OutAccount As Account = GetOutAccount(CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0))
 
         Dim balListTemp As List(Of Balance) = CType(CurrentRowItem.ExpPara(BalList), List(Of Balance))
         If OutAccount.AcctCode = "" Then
             Return
         End If
         For r = 0 To balListTemp.Count - 1 Step 1
-            ' Rows are matched on the full code cell and the full name kept in kmmc; no currency
+            ' Rows are matched on the base code and the full name kept in kmmc; no currency
             ' condition applies here.
-            If balListTemp(r).AcctCode = FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) Then
+            If balListTemp(r).AcctCode = CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) Then
                 balance_Qty = balListTemp(r)
                 Exit For
             End If
@@ -1422,6 +1429,7 @@ Public Class JDY_Excel
             End If
 
             vchListTemp = CType(CurrentRowItem.ExpPara(VchList), List(Of Vch))
+            vchItem = New Vch
             For j1 = 0 To vchListTemp.Count - 1 Step 1
                 ' A line matches on the exact date text, the voucher number and the base account
                 ' code, so both sheets must write dates the same way. The first match wins. When

@@ -417,24 +417,26 @@ Public Class K3Std
             StrSQL &= vbCrLf & "                                               and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=true"
             StrSQL &= vbCrLf & "                )"
             StrSQL &= vbCrLf & "      )" & Me.AppendColName("BegBal")
-            ' Year-to-date totals come from the period 1 row with the same account, object, class,
-            ' currency and FBase. That row is picked by key, not by the exported period.
-            StrSQL &= vbCrLf & ",(select x.FYtdDebit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)" & Me.AppendColName("FX_LJ_JF")  '本期累计借方,
-            StrSQL &= vbCrLf & ",(select x.FYtdCredit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)" & Me.AppendColName("FX_LJ_DF")  '本期累计贷方,
+            ' Year-to-date totals come from the period 1 row with the same account, object, class
+            ' and currency, picked by key, not by the exported period. The row's own FBase gives the
+            ' foreign totals; the base-currency totals, as BegBal, take the FBase=true row unless
+            ' the currency is RMB.
+            StrSQL &= vbCrLf & ",(select x.FYtdDebit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)" & Me.AppendColName("FX_LJ_JF_WB")  '本期累计外币借方,
+            StrSQL &= vbCrLf & ",(select x.FYtdCredit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)" & Me.AppendColName("FX_LJ_DF_WB")  '本期累计外币贷方,
             StrSQL &= vbCrLf & ",iif(b.FCyID='RMB'"
             StrSQL &= vbCrLf & "               ,(select x.FYtdDebit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)"
             StrSQL &= vbCrLf & "               ,(select top 1 FYtdDebit from GLBal x "
             StrSQL &= vbCrLf & "                                       where x.fAcctID=b.fAcctID and x.fPeriod=1 "
             StrSQL &= vbCrLf & "                                       and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=true"
             StrSQL &= vbCrLf & "                )"
-            StrSQL &= vbCrLf & "      )" & Me.AppendColName("FX_LJ_JF_WB")  '本期累计外币借方,
+            StrSQL &= vbCrLf & "      )" & Me.AppendColName("FX_LJ_JF")  '本期累计借方,
             StrSQL &= vbCrLf & ",iif(b.FCyID='RMB'"
             StrSQL &= vbCrLf & "               ,(select x.FYtdCredit from GLBal x where x.fAcctID=b.fAcctID and x.fPeriod=1 and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=b.FBase)"
             StrSQL &= vbCrLf & "               ,(select top 1 FYtdCredit from GLBal x "
             StrSQL &= vbCrLf & "                                       where x.fAcctID=b.fAcctID and x.fPeriod=1 "
             StrSQL &= vbCrLf & "                                       and x.fObjID=b.fObjID and x.fClsID=b.fClsID  and x.FCyID=b.FCyID and x.FBase=true"
             StrSQL &= vbCrLf & "                )"
-            StrSQL &= vbCrLf & "      )" & Me.AppendColName("FX_LJ_DF_WB")  '本期累计外币贷方,
+            StrSQL &= vbCrLf & "      )" & Me.AppendColName("FX_LJ_DF")  '本期累计贷方,
             ' Quantity year-to-date uses the period 1 GLQtyBal row keyed on the joined q row. When
             ' q found no match these columns are Null.
             StrSQL &= vbCrLf & ",(select x.FYtdDebit from GLQtyBal x where x.fAcctID=q.fAcctID and x.fPeriod=1 and x.fObjID=q.fObjID and x.fClsID=q.fClsID )" & Me.AppendColName("FX_LJ_JF_SL")  '本期累计数量借方,

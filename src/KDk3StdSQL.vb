@@ -77,6 +77,7 @@ Public Class KDk3RISESQL
         Try
             Dim km_name As String() = menu_key.GetSubKeyNames()
             For Each km In km_name
+                If regkey IsNot Nothing Then regkey.Close()
                 regkey = menu_key.OpenSubKey(km)
                 key = ""
 
@@ -88,7 +89,7 @@ Public Class KDk3RISESQL
                     ' 不符合就查找其他的
                 Else
                     DisplayName = key
-                    DisplayVersion = regkey.GetValue("DisplayVersion").ToString.Trim
+                    DisplayVersion = regkey.GetValue("DisplayVersion", "").ToString.Trim
 
                     If DisplayVersion <> "" Then
                         If DisplayName.Contains(DisplayVersion) Then
@@ -109,7 +110,7 @@ Public Class KDk3RISESQL
             Next
         Catch
         Finally
-            ' Only the parent key is closed here.
+            If regkey IsNot Nothing Then regkey.Close()
             If menu_key IsNot Nothing Then
                 menu_key.Close()
             End If
@@ -131,7 +132,7 @@ Public Class KDk3StdSQL
         Dim strVersions As String() = RegistryHelper.EnumKeys(Registry.LocalMachine, "SOFTWARE\金蝶软件(中国)有限公司")
         If strVersions.Length > 0 Then
             For i As Int32 = 0 To strVersions.Length - 1
-                If strVersions(i).ToString() = "金蝶 K/3" Then
+                If strVersions(i).ToString() = "金蝶 K/3" OrElse strVersions(i) Like "金蝶 K/3 V*" Then
                     If strVersions(i).Contains("V") Then
                         ' 找到版本号了
                         lst.Add(New SearchParameter(strVersions(i), ""))
@@ -201,6 +202,7 @@ Public Class KDk3StdSQL
         Try
             Dim km_name As String() = menu_key.GetSubKeyNames()
             For Each km In km_name
+                If regkey IsNot Nothing Then regkey.Close()
                 regkey = menu_key.OpenSubKey(km)
                 key = ""
 
@@ -210,7 +212,7 @@ Public Class KDk3StdSQL
                     ' 不符合就查找其他的
                 Else
                     DisplayName = key
-                    DisplayVersion = regkey.GetValue("DisplayVersion").ToString.Trim
+                    DisplayVersion = regkey.GetValue("DisplayVersion", "").ToString.Trim
 
                     If DisplayVersion <> "" Then
                         If DisplayName.Contains(DisplayVersion) Then
@@ -226,6 +228,7 @@ Public Class KDk3StdSQL
             Next
         Catch
         Finally
+            If regkey IsNot Nothing Then regkey.Close()
             If menu_key IsNot Nothing Then
                 menu_key.Close()
             End If

@@ -33,7 +33,7 @@ Public Class KisStdACC
                 If Version = "" Then
                     DisplayName = "金蝶KIS标准版"
                 End If
-                Results.Add(New SearchParameter(DisplayName & " V" & Version, ""))
+                Results.Add(New SearchParameter(DisplayName & CStr(IIf(Version <> "", " V" & Version, "")), ""))
             Else   'Windows XP  Windows 7  中有区别
                 ' This list is searched only when the native list gave no name; on 64-bit Windows
                 ' the 32-bit uninstall entries live under this node.
@@ -43,7 +43,7 @@ Public Class KisStdACC
                     If Version = "" Then
                         DisplayName = "金蝶KIS标准版"
                     End If
-                    Results.Add(New SearchParameter(DisplayName & " V" & Version, ""))
+                    Results.Add(New SearchParameter(DisplayName & CStr(IIf(Version <> "", " V" & Version, "")), ""))
                 End If
             End If
         End If
@@ -61,6 +61,7 @@ Public Class KisStdACC
         ' it.
         Try
             For Each strTemp As String In regAdd.GetSubKeyNames()
+                If rk IsNot Nothing Then rk.Close()
                 rk = regAdd.OpenSubKey(strTemp)
 
                 Dim TempDisplayName As String = ""
@@ -69,7 +70,7 @@ Public Class KisStdACC
                     Continue For
                 End If
                 DisplayName = TempDisplayName
-                DisplayVersion = rk.GetValue("DisplayVersion").ToString().Trim()
+                DisplayVersion = rk.GetValue("DisplayVersion", "").ToString().Trim()
                 If DisplayVersion <> "" Then
                     If DisplayName.Contains(DisplayVersion) Then
                         ' A name "X 9.1" with the version "9.1" becomes "X".
@@ -87,6 +88,7 @@ Public Class KisStdACC
             Next
         Catch
         Finally
+            If rk IsNot Nothing Then rk.Close()
             If regAdd IsNot Nothing Then
                 regAdd.Close()
             End If

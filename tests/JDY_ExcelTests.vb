@@ -35,6 +35,29 @@ Public Class JDY_ExcelTests
     End Sub
 
     <Fact>
+    Public Sub Collect_TwoCompanies_EachTakesItsOwnBalancesAndPeriods()
+        Dim Collector As New JDY_Excel
+        Dim Items As List(Of FinRowItem) = Accounts(Collector, Selection("科目列表_2007会计准则", "科目余额表_演示公司_2020年第3期", "jdy-two/科目余额表_乙公司_2021年第5期"))
+        Dim First As DataTable = Collector.Collect(Items(0)).Tables("Balance")
+        Dim Second As DataTable = Collector.Collect(Items(1)).Tables("Balance")
+        Assert.Equal("演示公司 3-12,乙公司 5-12", String.Join(",", Items.Select(Function(I) I.Name & " " & I.BegPeriod & "-" & I.EndPeriod)))
+        Assert.Equal("1001,1002,1122,1122,1403,1405,2202,4001,6001", Values(First, "AcctCode"))
+        Assert.Equal("1001,1122", Values(Second, "AcctCode"))
+        Assert.Equal("50,700", Values(Second, "BegBal"))
+    End Sub
+
+    <Fact>
+    Public Sub Collect_AccountListAfterTheBalances_GivesItsSystemAndTheForeignAmountsOfItems()
+        Dim Collector As New JDY_Excel
+        Dim Item As FinRowItem = Accounts(Collector, Selection("jdy-two/科目余额表_乙公司_2021年第5期", "jdy-two/外币科目余额表_乙公司_2021年第5期", "jdy-two/科目列表_2013小企业")).Single()
+        Dim Result As DataSet = Collector.Collect(Item)
+        ' 3001 is of category 3 under 2013小企业 (6 under 2007会计准则).
+        Assert.Equal("1,1,3", Values(Result.Tables("Account"), "AcctCate"))
+        Dim Receivable As DataRow = Result.Tables("Balance").Rows(1)
+        Assert.Equal("C09,USD,100,40", String.Join(",", Receivable("ProjCode1"), Receivable("FX_CurNO"), Receivable("FX_BAmount_s"), Receivable("FX_LJ_JF_WB")))
+    End Sub
+
+    <Fact>
     Public Sub Accounts_ThrowItsOwnMessages()
         Dim NoBalance As Exception = Assert.Throws(Of Exception)(Sub() Accounts(New JDY_Excel, Selection("科目列表_2007会计准则", "凭证列表_演示公司")))
         Assert.Contains("未发现余额表", NoBalance.Message)
@@ -92,6 +115,7 @@ Public Class JDY_ExcelTests
 
     <Fact>
     Public Sub Collect_Voucher_TakesItsMakerFromTheVoucherList()
+        ' The last line of 凭证列表, 2221 in 记-2, matches no voucher line and changes none.
         Dim Voucher As DataTable = Collected.Result.Tables("Voucher")
         Assert.Equal("1122,6001,1405,2202", Values(Voucher, "AcctCode"))
         Assert.Equal("王会计,王会计,赵会计,赵会计", Values(Voucher, "MakeUser"))

@@ -57,8 +57,9 @@ Public Class K3StdTests
         Assert.Equal(",,,,,V01", Values(Balance, "ProjCode4"))
         Assert.Equal("1000,100,500,500,2000,-800", Values(Balance, "FX_BAmount_s"))
         Assert.Equal("1000,700,500,500,2000,-800", Values(Balance, "BegBal"))
-        Assert.Equal("100,10,,,,", Values(Balance, "FX_LJ_JF"))
-        Assert.Equal("100,70,,,,", Values(Balance, "FX_LJ_JF_WB"))
+        ' 1002 is USD: 70 in the base currency (FBase true), 10 in USD.
+        Assert.Equal("100,70,,,,", Values(Balance, "FX_LJ_JF"))
+        Assert.Equal("100,10,,,,", Values(Balance, "FX_LJ_JF_WB"))
         Assert.Equal(",,,,2,", Values(Balance, "FX_LJ_JF_SL"))
         Assert.Equal("1001,1001,2202", Values(Result.Tables("BalanceFull"), "Code"))
 
