@@ -111,9 +111,6 @@ Public Class JDY_Excel
                 ' pair is skipped, and the first one's period is kept for it.
                 If checkdate.Contains(sAcctName & nYear) Then Continue For
                 checkdate.Add(sAcctName & nYear)
-                ' GetPeriods lists periods from here to 12, and ReadBal reads only this file, for
-                ' this row item.
-                startP = nMonth
                 fin = New Std.FinRowItem
                 fin.Code = ""
                 fin.Name = sAcctName
@@ -128,6 +125,8 @@ Public Class JDY_Excel
                 ' kjzd is the accounting system from the 科目列表 file seen before this point in the
                 ' path list, or, if there was none, from the next one after it.
                 fin.ExpPara.Add("kjzd", sKJZZ)
+                ' GetPeriods lists periods from startP to 12, and ReadBal reads only this file, for
+                ' this row item.
                 fin.ExpPara.Add("startP", nMonth)
                 fin.ExpPara.Add("kmyeb", _argList(i))
                 ' Both flags start False. ReadAccount sets them when the account list has 外币 or 数量
@@ -749,7 +748,7 @@ Public Class JDY_Excel
             ' Only accounts whose 外币 column is filled and is not "RMB" take foreign amounts. The
             ' match needs both the base code, as AddBalRow keeps it, and the full name text, which
             ' AddBalRow keeps in kmmc.
-            If balListTemp(r).AcctCode = CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) And OutAccount.wb.Trim <> "RMB" And OutAccount.wb <> "" Then
+            If balListTemp(r).AcctCode = OutAccount.AcctCode And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) And OutAccount.wb.Trim <> "RMB" And OutAccount.wb <> "" Then
                 balance_wb = balListTemp(r)
                 Exit For
             End If
@@ -889,7 +888,7 @@ Public Class JDY_Excel
         For r = 0 To balListTemp.Count - 1 Step 1
             ' Rows are matched on the base code and the full name kept in kmmc; no currency
             ' condition applies here.
-            If balListTemp(r).AcctCode = CStr(FormatValue(dr(dictIndex("AcctCode")), Enums.iDataFormat.iString)).Split("_")(0) And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) Then
+            If balListTemp(r).AcctCode = OutAccount.AcctCode And balListTemp(r).kmmc = FormatValue(dr(dictIndex("AcctName")), Enums.iDataFormat.iString) Then
                 balance_Qty = balListTemp(r)
                 Exit For
             End If
