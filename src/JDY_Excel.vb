@@ -47,13 +47,11 @@ Public Class JDY_Excel
     Protected Overrides Function GetAccounts() As System.Collections.Generic.List(Of Std.FinRowItem)
         Dim _DtAcctList As DataTable
         Dim _R As List(Of Std.FinRowItem) = New List(Of Std.FinRowItem)
-        Dim _RESULT As List(Of Std.FinRowItem)
         Dim nYear As Integer, nMonth As Integer
         Dim sAcctName As String
         Dim sKJZZ As String = ""
         Dim checkdate As List(Of String) = New List(Of String)
         Dim fin As FinRowItem
-        _RESULT = _R
         ''初始化数据库连接
         Me.CurrentMainConfig.MainConn = ConnectService.Instance.CreateProvider(Me.CurrentMainConfig.DataBaseType,
                                                                 Me.CurrentMainConfig.ConnectParamter.DataBase, ";Extended Properties='Excel 8.0;HDR=NO;IMEX=1'")
@@ -142,8 +140,7 @@ Public Class JDY_Excel
         ' No usable balance file means there is nothing to collect.
         If _R.Count = 0 Then Throw New Exception("读取账套信息失败，选择文件中未发现余额表或格式有误！")
 
-        _RESULT = _R
-        Return _RESULT
+        Return _R
     End Function
     ''' <summary>
     ''' 获取金蝶账套名称
@@ -235,7 +232,6 @@ Public Class JDY_Excel
         Dim _DtAcctDetail As DataTable
         Dim _DtCode As DataTable
         Dim sCode As String
-        Dim sFileList As List(Of String) = New List(Of String)
         Dim dictionaryTitleIndex As Dictionary(Of String, Integer) = New Dictionary(Of String, Integer)
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
@@ -488,7 +484,6 @@ Public Class JDY_Excel
         Dim _DtAcctList As DataTable
         Dim _R As DataTable
         Dim sCode As String
-        Dim sKJZZ = ""
         ''遍历所有表格
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
@@ -645,7 +640,6 @@ Public Class JDY_Excel
         Dim _DtAcctDetail As DataTable
         Dim _DtCode As DataTable
         Dim sCode As String
-        Dim sFileList As List(Of String) = New List(Of String)
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
             Dim fileName As String = FileOperator.GetFileNameWOExt(_argList(i))
@@ -777,7 +771,6 @@ Public Class JDY_Excel
         Dim _DtAcctDetail As DataTable
         Dim _DtCode As DataTable
         Dim sCode As String
-        Dim sFileList As List(Of String) = New List(Of String)
         Dim dictionaryTitleIndex As Dictionary(Of String, Integer) = New Dictionary(Of String, Integer)
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
@@ -915,7 +908,6 @@ Public Class JDY_Excel
         Dim _DtCode As DataTable
         Dim sCode As String
         Dim _Dp As DataProvider
-        Dim sFileList As List(Of String) = New List(Of String)
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
             Dim fileName As String = FileOperator.GetFileNameWOExt(_argList(i))
@@ -1110,7 +1102,6 @@ Public Class JDY_Excel
                 If dictionaryTitleIndex("hl") = -1 Then
                     Continue For
                 End If
-                sFileList.Add(tablename)
                 ' Data starts at row 1; heading rows are dropped by AddVchRow.
                 For r As Integer = 1 To _DtAcctDetail.Rows.Count - 1 Step 1
 
@@ -1227,7 +1218,6 @@ Public Class JDY_Excel
         Dim _DtCode As DataTable
         Dim sCode As String
         Dim _Dp As DataProvider
-        Dim sFileList As List(Of String) = New List(Of String)
         Dim _argList() As String = Strings.Split(Me.CurrentMainConfig.ConnectParamter.DataBase, ";")
         For i As Integer = 0 To _argList.Length - 1 Step 1
             Dim fileName As String = FileOperator.GetFileNameWOExt(_argList(i))
@@ -1333,7 +1323,6 @@ Public Class JDY_Excel
         Dim sZDR As String = ""
         Dim sSH As String = ""
         Dim j1 As Integer
-        vchListTemp = New List(Of Vch)
         If FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("rq")), Enums.iDataFormat.iString).ToString().Trim = "" Or FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("pzzh")), Enums.iDataFormat.iString).ToString().Trim = "" Or FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("km")), Enums.iDataFormat.iString).ToString().Trim = "" Then
             Return
         End If
@@ -1344,7 +1333,6 @@ Public Class JDY_Excel
         sPzh = FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("pzzh")), Enums.iDataFormat.iString).ToString().Split(New Char() {"-"c})(1).Trim
         sZDR = CStr(FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("zdr")), Enums.iDataFormat.iString))
         sSH = CStr(FormatValue(dtTemp.Rows(iIndex).Item(dictIndex("shr")), Enums.iDataFormat.iString))
-        rowIndex = iIndex
         For rowIndex = iIndex To dtTemp.Rows.Count - 1 Step 1
             If FormatValue(dtTemp.Rows(rowIndex).Item(dictIndex("km")), Enums.iDataFormat.iString).ToString() = "" Or FormatValue(dtTemp.Rows(rowIndex).Item(dictIndex("km")), Enums.iDataFormat.iString).ToString().Trim().Contains(" ") = False Then
                 Continue For
@@ -1963,7 +1951,6 @@ Public Class JDY_Excel
     Protected Overrides Function TransferICType() As Boolean
         Dim sPath As String = ""
 
-        sPath = ""
         Return CurrentTransfer.TranData(sPath)
     End Function
 

@@ -74,14 +74,13 @@ Public Class K3Std
 
     End Sub
     Protected Overrides Function AutoGet() As Boolean
-        Dim Res As Boolean = False
         ' An empty parameter is filled from GetKingDeePath. If that is still empty, the method
         ' returns False without setting a database.
         If Me.CurrentSearchResult.Parameter = "" Then
             Me.CurrentSearchResult.Parameter = KdHelp.GetKingDeePath
         End If
         If Me.CurrentSearchResult.Parameter = "" Then
-            Return Res
+            Return False
         End If
         ' The KAM file name is appended, so GetAccounts will take the account-set branch.
         Me.CurrentMainConfig.ConnectParamter.DataBase = Me.CurrentSearchResult.Parameter & "\KdAisMng.KAM"
@@ -89,16 +88,10 @@ Public Class K3Std
     End Function
 
     Protected Overrides Function InstallResults() As List(Of SearchParameter)
-        Dim Res As List(Of SearchParameter) = New List(Of SearchParameter)
-        Dim sRegAddress As String = ""
-        Dim sRegSerial As String = ""
-        Dim sRegName As String = ""
-
-        Return Res
+        Return New List(Of SearchParameter)
     End Function
     Protected Overrides Function GetAccounts() As List(Of FinRowItem)
         Dim Res As New List(Of FinRowItem)
-        Dim FRes As List(Of FinRowItem) = Res
         ' A KAM path means the account-set manager file; anything after the first ';' is cut off
         ' before opening it. Any other value is read as a ';'-separated list of data files.
         If Me.CurrentMainConfig.ConnectParamter.DataBase.EndsWith("KAM") Then
@@ -153,7 +146,6 @@ Public Class K3Std
                 End If
             Next
         End If
-        FRes = Res
         Return Res
     End Function
 
@@ -181,8 +173,7 @@ Public Class K3Std
     ''' </summary>
     Private Function OnGetKingDeeOption(ByVal sKey As String) As Object
         Me.CurrentRowItem.ItemConn.CommandText = "Select " & sKey & " from GLPref"
-        Dim Obj As Object = Me.CurrentRowItem.ItemConn.GetValue
-        Return Obj
+        Return Me.CurrentRowItem.ItemConn.GetValue
     End Function
 
     ''' <summary>
@@ -530,7 +521,6 @@ Public Class K3Std
     End Function
     Protected Overrides Function TransferICType() As Boolean
         Dim StrSQL As String = ""
-        StrSQL = ""
         Return Me.CurrentTransfer.TranData(StrSQL)
 
     End Function

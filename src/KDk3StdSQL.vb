@@ -11,12 +11,9 @@ Public Class KDk3RISESQL
 
     Protected Overrides Function InstallResults() As List(Of SearchParameter)
         Dim lst As New List(Of SearchParameter)
-        Dim strTmp As String, DisplayName As String
-        Dim strzcb As String = "", DisplayVersion As String, strLikeName As String
+        Dim strTmp As String, DisplayVersion As String
 
         strTmp = ""
-        DisplayName = ""
-        strLikeName = ""
         DisplayVersion = ""
 
         'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 RISE_V10.3_SP2
@@ -79,8 +76,6 @@ Public Class KDk3RISESQL
             For Each km In km_name
                 If regkey IsNot Nothing Then regkey.Close()
                 regkey = menu_key.OpenSubKey(km)
-                key = ""
-
                 key = CStr(regkey.GetValue("DisplayName"))
 
                 ' CStr of a missing DisplayName gives an empty string, which cannot match a
@@ -152,12 +147,9 @@ Public Class KDk3StdSQL
             Next
         End If
 
-        Dim strTmp As String, DisplayName As String
-        Dim strzcb As String = "", DisplayVersion As String, strLikeName As String
+        Dim strTmp As String, DisplayVersion As String
 
         strTmp = ""
-        DisplayName = ""
-        strLikeName = ""
         DisplayVersion = ""
 
         'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 WISE_V10.3_SP2
@@ -204,8 +196,6 @@ Public Class KDk3StdSQL
             For Each km In km_name
                 If regkey IsNot Nothing Then regkey.Close()
                 regkey = menu_key.OpenSubKey(km)
-                key = ""
-
                 key = CStr(regkey.GetValue("DisplayName"))
 
                 If Not key Like LikeName Then

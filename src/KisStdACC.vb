@@ -64,8 +64,7 @@ Public Class KisStdACC
                 If rk IsNot Nothing Then rk.Close()
                 rk = regAdd.OpenSubKey(strTemp)
 
-                Dim TempDisplayName As String = ""
-                TempDisplayName = CStr(rk.GetValue("DisplayName"))
+                Dim TempDisplayName As String = CStr(rk.GetValue("DisplayName"))
                 If Not TempDisplayName Like LikeName Then
                     Continue For
                 End If

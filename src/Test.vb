@@ -76,11 +76,8 @@ Public Class Test
 
     '转换期间
     Protected Overrides Function TransferPeriod() As Boolean
-        Dim Result As Boolean = False
         ' Period text comes from GetPeriodSQL for account periods, with 0 as the second argument.
-        Result = CurrentTransfer.TranData(GetPeriodSQL(ePeriodType.Account, 0))
-
-        Return Result
+        Return CurrentTransfer.TranData(GetPeriodSQL(ePeriodType.Account, 0))
     End Function
 
     '转换项目
@@ -129,7 +126,6 @@ Public Class Test
     '进销存类型
     Protected Overrides Function TransferICType() As Boolean
         Dim strSQL As String = ""
-        strSQL = ""
         Return CurrentTransfer.TranData(strSQL)
     End Function
     '进销存项目
