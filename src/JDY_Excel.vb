@@ -94,9 +94,9 @@ Public Class JDY_Excel
                 Try
                     ' Splitting "2019年第3期" on "年第" and "期" gives {"2019", "3"}. Any failure here,
                     ' such as a missing part, is reported as one message about the file name.
-                    Dim dictestStr() As String = fileName.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)(2).Split(New String() {"年第", "期"}, System.StringSplitOptions.RemoveEmptyEntries)
-                    nYear = CInt(FormatValue(dictestStr(0), Enums.iDataFormat.iInteger))
-                    nMonth = CInt(FormatValue(dictestStr(1), Enums.iDataFormat.iInteger))
+                    Dim yearPeriod() As String = fileName.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)(2).Split(New String() {"年第", "期"}, System.StringSplitOptions.RemoveEmptyEntries)
+                    nYear = CInt(FormatValue(yearPeriod(0), Enums.iDataFormat.iInteger))
+                    nMonth = CInt(FormatValue(yearPeriod(1), Enums.iDataFormat.iInteger))
 
                 Catch
                     Throw New Exception("读取账套信息失败，未能识别到科目余额表或科目余额表文件名称格式有误！")
@@ -1161,49 +1161,49 @@ Public Class JDY_Excel
             vchItem.ProjCode5 = ""
             vchItem.ProjName6 = ""
             vchItem.ProjCode6 = ""
-            Dim clounm As List(Of String) = New List(Of String)
-            clounm.AddRange(New String() {"客户", "供应商", "职员", "项目", "部门", "存货"})
+            Dim builtInTypes As List(Of String) = New List(Of String)
+            builtInTypes.AddRange(New String() {"客户", "供应商", "职员", "项目", "部门", "存货"})
             ' For each auxiliary type of the account, the code comes from the column named after
             ' that type when it is one of the six built-in types. Any other type reads 自定义辅助核算编码,
             ' so two custom types on one account get the same code. Only codes are stored here;
             ' item names come from the balance and voucher-list sheets.
             If OutAccount.listcode.Count > 0 Then
-                If clounm.Contains(OutAccount.listcode(0)) Then
+                If builtInTypes.Contains(OutAccount.listcode(0)) Then
                     vchItem.ProjCode1 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(0))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode1 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
                 End If
             End If
             If OutAccount.listcode.Count > 1 Then
-                If clounm.Contains(OutAccount.listcode(1)) Then
+                If builtInTypes.Contains(OutAccount.listcode(1)) Then
                     vchItem.ProjCode2 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(1))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode2 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
                 End If
             End If
             If OutAccount.listcode.Count > 2 Then
-                If clounm.Contains(OutAccount.listcode(2)) Then
+                If builtInTypes.Contains(OutAccount.listcode(2)) Then
                     vchItem.ProjCode3 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(2))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode3 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
                 End If
             End If
             If OutAccount.listcode.Count > 3 Then
-                If clounm.Contains(OutAccount.listcode(3)) Then
+                If builtInTypes.Contains(OutAccount.listcode(3)) Then
                     vchItem.ProjCode4 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(3))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode4 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
                 End If
             End If
             If OutAccount.listcode.Count > 4 Then
-                If clounm.Contains(OutAccount.listcode(4)) Then
+                If builtInTypes.Contains(OutAccount.listcode(4)) Then
                     vchItem.ProjCode5 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(4))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode5 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
                 End If
             End If
             If OutAccount.listcode.Count > 5 Then
-                If clounm.Contains(OutAccount.listcode(5)) Then
+                If builtInTypes.Contains(OutAccount.listcode(5)) Then
                     vchItem.ProjCode6 = CStr(FormatValue(dr(dictIndex(OutAccount.listcode(5))), Enums.iDataFormat.iString))
                 Else
                     vchItem.ProjCode6 = CStr(FormatValue(dr(dictIndex("自定义辅助核算编码")), Enums.iDataFormat.iString))
@@ -1348,66 +1348,66 @@ Public Class JDY_Excel
             ' it.
             If sKM.Contains("_") Then
                 sAcct = sKM.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)(0)
-                f = sKM.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)
-                c = sProjName.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)
+                c = sKM.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)
+                f = sProjName.Split(New String() {"_"}, System.StringSplitOptions.RemoveEmptyEntries)
 
                 Dim OutAccount As Account = GetOutAccount(sAcct)
                 If OutAccount.listcode.Count > 0 Then
                     If dicHS.ContainsKey(OutAccount.listcode(0)) Then
-                        If dicHS(OutAccount.listcode(0)).ContainsKey(f(1)) Then
-                            ' Code segments (f) and name segments (c) are aligned from the right,
-                            ' so c(k + c.Length - f.Length) pairs code segment k with its name.
+                        If dicHS(OutAccount.listcode(0)).ContainsKey(c(1)) Then
+                            ' Code segments (c) and name segments (f) are aligned from the right,
+                            ' so f(k + f.Length - c.Length) pairs code segment k with its name.
                             ' For the code "1122_C01" (two segments) and the name "资产_应收账款_客户A"
-                            ' (three segments), k = 1 gives c(1 + 3 - 2) = c(2) = "客户A". Extra
+                            ' (three segments), k = 1 gives f(1 + 3 - 2) = f(2) = "客户A". Extra
                             ' leading parent names in the name text are therefore passed over.
-                            dicHS(OutAccount.listcode(0))(f(1)) = c(1 + c.Length - f.Length)
+                            dicHS(OutAccount.listcode(0))(c(1)) = f(1 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(0)).Add(f(1), c(1 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(0)).Add(c(1), f(1 + f.Length - c.Length))
                         End If
                     End If
                 End If
                 If OutAccount.listcode.Count > 1 Then
                     If dicHS.ContainsKey(OutAccount.listcode(1)) Then
-                        If dicHS(OutAccount.listcode(1)).ContainsKey(f(2)) Then
-                            dicHS(OutAccount.listcode(1))(f(2)) = c(2 + c.Length - f.Length)
+                        If dicHS(OutAccount.listcode(1)).ContainsKey(c(2)) Then
+                            dicHS(OutAccount.listcode(1))(c(2)) = f(2 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(1)).Add(f(2), c(2 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(1)).Add(c(2), f(2 + f.Length - c.Length))
                         End If
                     End If
                 End If
                 If OutAccount.listcode.Count > 2 Then
                     If dicHS.ContainsKey(OutAccount.listcode(2)) Then
-                        If dicHS(OutAccount.listcode(2)).ContainsKey(f(3)) Then
-                            dicHS(OutAccount.listcode(2))(f(3)) = c(3 + c.Length - f.Length)
+                        If dicHS(OutAccount.listcode(2)).ContainsKey(c(3)) Then
+                            dicHS(OutAccount.listcode(2))(c(3)) = f(3 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(2)).Add(f(3), c(3 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(2)).Add(c(3), f(3 + f.Length - c.Length))
                         End If
                     End If
                 End If
                 If OutAccount.listcode.Count > 3 Then
                     If dicHS.ContainsKey(OutAccount.listcode(3)) Then
-                        If dicHS(OutAccount.listcode(3)).ContainsKey(f(4)) Then
-                            dicHS(OutAccount.listcode(3))(f(4)) = c(4 + c.Length - f.Length)
+                        If dicHS(OutAccount.listcode(3)).ContainsKey(c(4)) Then
+                            dicHS(OutAccount.listcode(3))(c(4)) = f(4 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(3)).Add(f(4), c(4 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(3)).Add(c(4), f(4 + f.Length - c.Length))
                         End If
                     End If
                 End If
                 If OutAccount.listcode.Count > 4 Then
                     If dicHS.ContainsKey(OutAccount.listcode(4)) Then
-                        If dicHS(OutAccount.listcode(4)).ContainsKey(f(5)) Then
-                            dicHS(OutAccount.listcode(4))(f(5)) = c(5 + c.Length - f.Length)
+                        If dicHS(OutAccount.listcode(4)).ContainsKey(c(5)) Then
+                            dicHS(OutAccount.listcode(4))(c(5)) = f(5 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(4)).Add(f(5), c(5 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(4)).Add(c(5), f(5 + f.Length - c.Length))
                         End If
                     End If
                 End If
                 If OutAccount.listcode.Count > 5 Then
                     If dicHS.ContainsKey(OutAccount.listcode(5)) Then
-                        If dicHS(OutAccount.listcode(5)).ContainsKey(f(6)) Then
-                            dicHS(OutAccount.listcode(5))(f(6)) = c(6 + c.Length - f.Length)
+                        If dicHS(OutAccount.listcode(5)).ContainsKey(c(6)) Then
+                            dicHS(OutAccount.listcode(5))(c(6)) = f(6 + f.Length - c.Length)
                         Else
-                            dicHS(OutAccount.listcode(5)).Add(f(6), c(6 + c.Length - f.Length))
+                            dicHS(OutAccount.listcode(5)).Add(c(6), f(6 + f.Length - c.Length))
                         End If
                     End If
                 End If
@@ -1512,17 +1512,17 @@ Public Class JDY_Excel
         Next
     End Sub
     Private Sub AddFA(ByVal iPeriod As Integer, ByVal dr As Global.System.Data.DataRow)
-        Dim Column11IsTitle As Integer
+        Dim iTitleRow As Integer
         Dim faItem As FA
         If FormatValue(dr(0), Enums.iDataFormat.iString) = "" OrElse FormatValue(dr(1), Enums.iDataFormat.iString) = "" Then
             Return
         End If
         If FormatValue(dr(0), Enums.iDataFormat.iString) <> "资产编码" Then
-            Column11IsTitle = 0
+            iTitleRow = 0
         Else
-            Column11IsTitle = 1
+            iTitleRow = 1
         End If
-        If Column11IsTitle Then Return
+        If iTitleRow Then Return
         faItem.IntPeriod = iPeriod
         faItem.FACode = CStr(FormatValue(dr(0), Enums.iDataFormat.iString))
         faItem.FAName = CStr(FormatValue(dr(1), Enums.iDataFormat.iString))
@@ -1814,22 +1814,22 @@ Public Class JDY_Excel
             dRow("ProjCode4") = balListTemp(i).ProjCode4
             dRow("ProjCode5") = balListTemp(i).ProjCode5
             dRow("ProjCode6") = balListTemp(i).ProjCode6
-            Dim Outacount As Account = GetOutAccount(balListTemp(i).AcctCode)
+            Dim OutAccount As Account = GetOutAccount(balListTemp(i).AcctCode)
             ' Every balance must have its base account in the account list.
-            If Outacount.AcctCode = "" Then
+            If OutAccount.AcctCode = "" Then
                 Throw New Exception("在科目表中未找到科目[" & balListTemp(i).AcctCode & "],无法初始化科目方向！")
             End If
             ' The opening balance is signed by the account direction. For a debit-normal account,
             ' a credit opening of 200 gives -200. For a credit-normal account, a debit opening of
             ' 300 gives -300. When the credit side is non-zero, it alone is used.
             If Not balListTemp(i).B_C = 0 Then
-                If Outacount.AcctDC = "借" Then
+                If OutAccount.AcctDC = "借" Then
                     dRow("BegBal") = balListTemp(i).B_C * -1
                 Else
                     dRow("BegBal") = balListTemp(i).B_C
                 End If
             Else
-                If Outacount.AcctDC = "借" Then
+                If OutAccount.AcctDC = "借" Then
                     dRow("BegBal") = balListTemp(i).B_D
                 Else
                     dRow("BegBal") = balListTemp(i).B_D * -1
@@ -1841,7 +1841,7 @@ Public Class JDY_Excel
             dRow("FX_CurName") = balListTemp(i).FX_Acct_WBBZ
             ' The foreign opening amount is debit minus credit, signed the same way. For example,
             ' debit 1000 and credit 0 on a credit-normal account gives -1000.
-            dRow("FX_BAmount_s") = (balListTemp(i).B_WB_D - balListTemp(i).B_WB_C) * IIf(Outacount.AcctDC = "借", 1, -1)
+            dRow("FX_BAmount_s") = (balListTemp(i).B_WB_D - balListTemp(i).B_WB_C) * IIf(OutAccount.AcctDC = "借", 1, -1)
             dRow("FX_LJ_JF") = balListTemp(i).FX_BAL_LJJF
             dRow("FX_LJ_DF") = balListTemp(i).FX_BAL_LJDF
             dRow("FX_LJ_JF_WB") = balListTemp(i).FX_BAL_WBLJJF

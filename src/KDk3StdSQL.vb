@@ -11,9 +11,9 @@ Public Class KDk3RISESQL
 
     Protected Overrides Function InstallResults() As List(Of SearchParameter)
         Dim lst As New List(Of SearchParameter)
-        Dim strTmp As String, DisplayVersion As String
+        Dim DisplayName As String, DisplayVersion As String
 
-        strTmp = ""
+        DisplayName = ""
         DisplayVersion = ""
 
         'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 RISE_V10.3_SP2
@@ -22,29 +22,29 @@ Public Class KDk3RISESQL
         If lst.Count = 0 Then
 
             'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 WISE_V10.3_SP1_RZ02
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 WISE*", strTmp, DisplayVersion)
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 WISE*", DisplayName, DisplayVersion)
             ' Tries the native uninstall view first, then the 32-bit Wow6432Node view.
-            If strTmp <> "" Then
+            If DisplayName <> "" Then
                 ' The result looks like "Name V10.3", or just the name when there is no version.
-                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
             Else
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 WISE*", strTmp, DisplayVersion)
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 WISE*", DisplayName, DisplayVersion)
 
-                If (strTmp <> "") Then
-                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+                If (DisplayName <> "") Then
+                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
                 End If
             End If
         End If
 
         ' The second product name is only searched when the first one found nothing.
         If lst.Count = 0 Then
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 RISE*", strTmp, DisplayVersion)
-            If strTmp <> "" Then
-                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 RISE*", DisplayName, DisplayVersion)
+            If DisplayName <> "" Then
+                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
             Else
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 RISE*", strTmp, DisplayVersion)
-                If (strTmp <> "") Then
-                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*Kingdee K/3 RISE*", DisplayName, DisplayVersion)
+                If (DisplayName <> "") Then
+                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
                 End If
             End If
         End If
@@ -60,30 +60,30 @@ Public Class KDk3RISESQL
     ''' </summary>
     Private Shared Sub SearchRegedit(ByVal strzcb As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
         Dim regkey As RegistryKey = Nothing
-        Dim km As String
-        Dim key As String
-        Dim menu_key As RegistryKey
+        Dim SubKeyName As String
+        Dim TempDisplayName As String
+        Dim regAdd As RegistryKey
 
         '在HKEY_LOCAL_MACHINE中打开Software\Microosoft\Windows\CurrentVersion\Uninstall项
-        menu_key = Registry.LocalMachine.OpenSubKey(strzcb)
-        If menu_key Is Nothing Then
+        regAdd = Registry.LocalMachine.OpenSubKey(strzcb)
+        If regAdd Is Nothing Then
             Exit Sub
         End If
 
         ' Any exception ends the scan silently, and the outputs keep whatever was set before it.
         Try
-            Dim km_name As String() = menu_key.GetSubKeyNames()
-            For Each km In km_name
+            Dim SubKeyNames As String() = regAdd.GetSubKeyNames()
+            For Each SubKeyName In SubKeyNames
                 If regkey IsNot Nothing Then regkey.Close()
-                regkey = menu_key.OpenSubKey(km)
-                key = CStr(regkey.GetValue("DisplayName"))
+                regkey = regAdd.OpenSubKey(SubKeyName)
+                TempDisplayName = CStr(regkey.GetValue("DisplayName"))
 
                 ' CStr of a missing DisplayName gives an empty string, which cannot match a
                 ' pattern with text between the wildcards.
-                If Not key Like LikeName Then
+                If Not TempDisplayName Like LikeName Then
                     ' 不符合就查找其他的
                 Else
-                    DisplayName = key
+                    DisplayName = TempDisplayName
                     DisplayVersion = regkey.GetValue("DisplayVersion", "").ToString.Trim
 
                     If DisplayVersion <> "" Then
@@ -106,8 +106,8 @@ Public Class KDk3RISESQL
         Catch
         Finally
             If regkey IsNot Nothing Then regkey.Close()
-            If menu_key IsNot Nothing Then
-                menu_key.Close()
+            If regAdd IsNot Nothing Then
+                regAdd.Close()
             End If
         End Try
     End Sub
@@ -147,9 +147,9 @@ Public Class KDk3StdSQL
             Next
         End If
 
-        Dim strTmp As String, DisplayVersion As String
+        Dim DisplayName As String, DisplayVersion As String
 
-        strTmp = ""
+        DisplayName = ""
         DisplayVersion = ""
 
         'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 WISE_V10.3_SP2
@@ -158,16 +158,16 @@ Public Class KDk3StdSQL
         If lst.Count = 0 Then
 
             'Software\Microsoft\Windows\CurrentVersion\Uninstall\KDRS_K/3 WISE_V10.3_SP1_RZ02
-            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*金蝶 K/3*", strTmp, DisplayVersion)
+            SearchRegedit("Software\Microsoft\Windows\CurrentVersion\Uninstall", "*金蝶 K/3*", DisplayName, DisplayVersion)
             ' Requires an exact name once the version is removed, so entries with extra words in
             ' the name are not accepted.
-            If strTmp = "金蝶 K/3" Then
-                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+            If DisplayName = "金蝶 K/3" Then
+                lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
             Else
-                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*金蝶 K/3*", strTmp, DisplayVersion)
+                SearchRegedit("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall", "*金蝶 K/3*", DisplayName, DisplayVersion)
 
-                If (strTmp = "金蝶 K/3") Then
-                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", strTmp, strTmp & " V" & DisplayVersion)), ""))
+                If (DisplayName = "金蝶 K/3") Then
+                    lst.Add(New SearchParameter(CStr(IIf(DisplayVersion = "", DisplayName, DisplayName & " V" & DisplayVersion)), ""))
                 End If
             End If
         End If
@@ -181,27 +181,27 @@ Public Class KDk3StdSQL
     ''' </summary>
     Private Shared Sub SearchRegedit(ByVal strzcb As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
         Dim regkey As RegistryKey = Nothing
-        Dim km As String
-        Dim key As String
-        Dim menu_key As RegistryKey
+        Dim SubKeyName As String
+        Dim TempDisplayName As String
+        Dim regAdd As RegistryKey
 
         '在HKEY_LOCAL_MACHINE中打开Software\Microosoft\Windows\CurrentVersion\Uninstall项
-        menu_key = Registry.LocalMachine.OpenSubKey(strzcb)
-        If menu_key Is Nothing Then
+        regAdd = Registry.LocalMachine.OpenSubKey(strzcb)
+        If regAdd Is Nothing Then
             Exit Sub
         End If
 
         Try
-            Dim km_name As String() = menu_key.GetSubKeyNames()
-            For Each km In km_name
+            Dim SubKeyNames As String() = regAdd.GetSubKeyNames()
+            For Each SubKeyName In SubKeyNames
                 If regkey IsNot Nothing Then regkey.Close()
-                regkey = menu_key.OpenSubKey(km)
-                key = CStr(regkey.GetValue("DisplayName"))
+                regkey = regAdd.OpenSubKey(SubKeyName)
+                TempDisplayName = CStr(regkey.GetValue("DisplayName"))
 
-                If Not key Like LikeName Then
+                If Not TempDisplayName Like LikeName Then
                     ' 不符合就查找其他的
                 Else
-                    DisplayName = key
+                    DisplayName = TempDisplayName
                     DisplayVersion = regkey.GetValue("DisplayVersion", "").ToString.Trim
 
                     If DisplayVersion <> "" Then
@@ -219,8 +219,8 @@ Public Class KDk3StdSQL
         Catch
         Finally
             If regkey IsNot Nothing Then regkey.Close()
-            If menu_key IsNot Nothing Then
-                menu_key.Close()
+            If regAdd IsNot Nothing Then
+                regAdd.Close()
             End If
         End Try
     End Sub

@@ -52,7 +52,7 @@ Public Class KisStdACC
     End Function
 
     Private Shared Sub SearchRegedit(ByVal strzcb As String, ByVal LikeName As String, ByRef DisplayName As String, ByRef DisplayVersion As String)
-        Dim rk As RegistryKey = Nothing
+        Dim regkey As RegistryKey = Nothing
         ' OpenSubKey returns Nothing for an absent key, and both ByRef outputs then keep their
         ' incoming values.
         Dim regAdd As RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(strzcb)
@@ -60,16 +60,16 @@ Public Class KisStdACC
         ' Any exception ends the scan silently, and the outputs keep whatever was assigned before
         ' it.
         Try
-            For Each strTemp As String In regAdd.GetSubKeyNames()
-                If rk IsNot Nothing Then rk.Close()
-                rk = regAdd.OpenSubKey(strTemp)
+            For Each SubKeyName As String In regAdd.GetSubKeyNames()
+                If regkey IsNot Nothing Then regkey.Close()
+                regkey = regAdd.OpenSubKey(SubKeyName)
 
-                Dim TempDisplayName As String = CStr(rk.GetValue("DisplayName"))
+                Dim TempDisplayName As String = CStr(regkey.GetValue("DisplayName"))
                 If Not TempDisplayName Like LikeName Then
                     Continue For
                 End If
                 DisplayName = TempDisplayName
-                DisplayVersion = rk.GetValue("DisplayVersion", "").ToString().Trim()
+                DisplayVersion = regkey.GetValue("DisplayVersion", "").ToString().Trim()
                 If DisplayVersion <> "" Then
                     If DisplayName.Contains(DisplayVersion) Then
                         ' A name "X 9.1" with the version "9.1" becomes "X".
@@ -87,7 +87,7 @@ Public Class KisStdACC
             Next
         Catch
         Finally
-            If rk IsNot Nothing Then rk.Close()
+            If regkey IsNot Nothing Then regkey.Close()
             If regAdd IsNot Nothing Then
                 regAdd.Close()
             End If
