@@ -35,8 +35,8 @@ Public Class JDY_Excel
         Return False
     End Function
 
-    Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of std.SearchParameter)
-        Return New List(Of std.SearchParameter)
+    Protected Overrides Function InstallResults() As System.Collections.Generic.List(Of Std.SearchParameter)
+        Return New List(Of Std.SearchParameter)
     End Function
 
     ''' <summary>

@@ -248,12 +248,12 @@ Public Class K3Std
                 StrSQL &= vbCrLf & " Order by fPeriod"
                 Return Me.CurrentTransfer.TranData(StrSQL)
             Case -1
-                Return Me.CurrentTransfer.TranData(GetPeriodSQL(0, 0))
+                Return Me.CurrentTransfer.TranData(GetPeriodSQL(ePeriodType.iAll, 0))
             Case Else
                 Dim DayPerPeriod As Integer = FormatValue(Me.OnGetKingDeeOption("FDaysPerPeriod"), iDataFormat.Int, 0)
                 ' Zero, negative or Null days per period fall back to 25.
                 If DayPerPeriod <= 0 Then DayPerPeriod = 25
-                Return Me.CurrentTransfer.TranData(GetPeriodSQL(1, DayPerPeriod))
+                Return Me.CurrentTransfer.TranData(GetPeriodSQL(ePeriodType.Account, DayPerPeriod))
         End Select
     End Function
 

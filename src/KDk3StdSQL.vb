@@ -127,7 +127,7 @@ Public Class KDk3StdSQL
         Dim strVersions As String() = RegistryHelper.EnumKeys(Registry.LocalMachine, "SOFTWARE\金蝶软件(中国)有限公司")
         If strVersions.Length > 0 Then
             For i As Int32 = 0 To strVersions.Length - 1
-                If strVersions(i).ToString() = "金蝶 K/3" OrElse strVersions(i) Like "金蝶 K/3 V*" Then
+                If strVersions(i) = "金蝶 K/3" OrElse strVersions(i) Like "金蝶 K/3 V*" Then
                     If strVersions(i).Contains("V") Then
                         ' 找到版本号了
                         lst.Add(New SearchParameter(strVersions(i), ""))
