@@ -215,7 +215,7 @@ Public Class JDY_Excel
         ' follow ReadVch.
         UpdateVch()
         If CBool(CurrentRowItem.ExpPara("sfslhs")) = True Then
-            ReadQtyBall()
+            ReadQtyBal()
         End If
         ReadFA()
 
@@ -225,7 +225,7 @@ Public Class JDY_Excel
         End If
     End Sub
     ''' <summary>
-    ''' 2.获取金蝶账套科目余额表
+    ''' 获取金蝶账套科目余额表
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub ReadBal()
@@ -475,7 +475,7 @@ Public Class JDY_Excel
     End Sub
 
     ''' <summary>
-    ''' 2.获取金蝶账套科目表
+    ''' 获取金蝶账套科目表
     ''' </summary>
     ''' <remarks></remarks>科目AcctList（CurrentDataRowItem）
     Private Sub ReadAccount()
@@ -767,7 +767,7 @@ Public Class JDY_Excel
         End If
 
     End Sub
-    Private Sub ReadQtyBall()
+    Private Sub ReadQtyBal()
         Dim _DtAcctDetail As DataTable
         Dim _DtCode As DataTable
         Dim sCode As String
@@ -853,13 +853,13 @@ Public Class JDY_Excel
                     Return
                 End If
                 For r = 1 To _DtAcctDetail.Rows.Count - 1 Step 1
-                    AddReadQtyBallRow(dictionaryTitleIndex, _DtAcctDetail.Rows(r))
+                    AddReadQtyBalRow(dictionaryTitleIndex, _DtAcctDetail.Rows(r))
                 Next
             Next
 
         Next
     End Sub
-    Private Sub AddReadQtyBallRow(ByVal dictIndex As Dictionary(Of String, Integer), ByVal dr As Global.System.Data.DataRow)
+    Private Sub AddReadQtyBalRow(ByVal dictIndex As Dictionary(Of String, Integer), ByVal dr As Global.System.Data.DataRow)
         Dim iTitleRow As Integer
         Dim balance_Qty As Balance = New Balance
         Dim r As Integer
@@ -1558,7 +1558,7 @@ Public Class JDY_Excel
         Return New Account
     End Function
     Protected Overrides Function TransferDefine() As Boolean
-        '1.定义数据 - 2.年度信息表SYS_PERIOD
+        '定义数据 - 年度信息表SYS_PERIOD
         '定义参数SYS_DEFINE：账套名称，账套路径，最大最小期间，会计制度，凭证精度
         Dim _Dt As DataTable = GetDefineData()
 
@@ -1969,7 +1969,7 @@ Public Class JDY_Excel
 
         Return CurrentTransfer.TranData(sPath)
     End Function
-    '7.1.进销存期初stockQC
+    '进销存期初stockQC
 
     Protected Overrides Function TransferICBal() As Boolean
         Dim sPath As String = ""
