@@ -14,11 +14,6 @@ Public Class JDY_Excel
     Inherits LibFinCollect
 
     ''' <summary>
-    ''' The first period to collect, taken in GetPeriods from the current row item's balance file name.
-    ''' </summary>
-    Private startP As Integer = 1
-
-    ''' <summary>
     ''' 获取源数据的初始化参数
     ''' </summary>
     ''' <remarks></remarks>
@@ -179,7 +174,7 @@ Public Class JDY_Excel
         '需要：返回期间列表；
         Dim _R As List(Of Integer) = New List(Of Integer)
         '添加所需要的月份，如果整个表采集的时候不需要月份，则不需要重载并返回列表
-        startP = CInt(CurrentRowItem.ExpPara("startP"))
+        Dim startP As Integer = CInt(CurrentRowItem.ExpPara("startP"))
         If startP = 0 Then startP = 1
         ' A startP of 3 gives periods 3 to 12; a value of 0 is treated as 1.
         For i As Integer = startP To 12 Step 1
